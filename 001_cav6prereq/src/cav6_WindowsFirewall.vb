@@ -1,4 +1,4 @@
-Module cav6_WindowsFirewall
+Public Module cav6_WindowsFirewall
 
     Private Function GetFwMgr() As NetFwTypeLib.INetFwMgr
         ' Created late-bound from its CLSID, so every call builds a new manager object.

@@ -1,4 +1,4 @@
-Module cav6_registry_sdk
+Public Module cav6_registry_sdk
 
 #Region "Standard Registry Functions"
 

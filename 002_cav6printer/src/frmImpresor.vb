@@ -48,7 +48,11 @@ Public Class frmImpresor
     End Sub
 
     Private Sub txtInput_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles txtInput.DragDrop
-        MsgBox(e.Data)
+        MsgBox(Join(e.Data.GetData(DataFormats.FileDrop), vbCrLf))
+    End Sub
+
+    Private Sub txtInput_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles txtInput.DragEnter
+        If e.Data.GetDataPresent(DataFormats.FileDrop) Then e.Effect = DragDropEffects.Copy
     End Sub
 
     Private Sub btnProcess_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnProcess.Click
