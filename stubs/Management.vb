@@ -45,10 +45,11 @@ Namespace Global.System.Management
         End Function
 
         Public Sub Put()
+            Dim name As String = CStr(GetPropertyValue("Name"))
             Dim lines As String() = File.ReadAllLines(path)
             For i As Integer = 0 To lines.Length - 1
-                If PrinterName(lines(i)) = CStr(GetPropertyValue("Name")) Then
-                    lines(i) = GetPropertyValue("Name") & "|" & GetPropertyValue("KeepPrintedJobs")
+                If PrinterName(lines(i)) = name Then
+                    lines(i) = name & "|" & GetPropertyValue("KeepPrintedJobs")
                 End If
             Next
             File.WriteAllLines(path, lines)
