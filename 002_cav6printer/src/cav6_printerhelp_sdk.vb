@@ -108,8 +108,9 @@ Module cav6_printerhelp_sdk
             Case "checkdotnet"
                 If strDone <> "" Then
                     If File.Exists(strDone) Then File.Delete(strDone)
+                    Dim result As String = testXps(strInput)
                     Dim oFicheroDone As New StreamWriter(strDone)
-                    oFicheroDone.Write(testXps(strInput))
+                    oFicheroDone.Write(result)
                     oFicheroDone.Close()
                     oFicheroDone.Dispose()
                 End If
@@ -129,13 +130,12 @@ Module cav6_printerhelp_sdk
                 If (res2 < lowres And strPages < res2) Then
                     Dim Info As New ProcessStartInfo()
                     Info.FileName = Environment.GetCommandLineArgs()(0)
-                    ' Empty values compare equal to Nothing, so those switches are left out. The
-                    ' session value is passed unquoted.
+                    ' Empty values compare equal to Nothing, so those switches are left out.
                     Info.Arguments = IIf(strAction <> Nothing, " -action:" & strAction, Nothing) &
                         IIf(strInput <> Nothing, " -input:" & Chr(34) & strInput & Chr(34), Nothing) &
                         IIf(strOutput <> Nothing, " -output:" & Chr(34) & strOutput & Chr(34), Nothing) &
                         IIf(strDone <> Nothing, " -done:" & Chr(34) & strDone & Chr(34), Nothing) &
-                        IIf(strSessionID <> Nothing, " -session:" & strSessionID, Nothing) &
+                        IIf(strSessionID <> Nothing, " -session:" & Chr(34) & strSessionID & Chr(34), Nothing) &
                         " -data:" & res2
                     Info.UseShellExecute = False
                     Info.WindowStyle = ProcessWindowStyle.Hidden
@@ -186,7 +186,8 @@ Module cav6_printerhelp_sdk
 
         For i As Integer = 0 To seq.DocumentPaginator.PageCount() - 1
         Next
-        Return seq.DocumentPaginator.PageCount.ToString
+        testXps = seq.DocumentPaginator.PageCount.ToString
+        xpsDoc.Close()
     End Function
     ''' <summary>
     ''' Returns the index after the last page rendered, which is StartPage if none were rendered, or
@@ -241,9 +242,8 @@ Module cav6_printerhelp_sdk
                 enc.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(renderBitmap))
                 errStep = 7
                 ' "%1" in the output name becomes the page index padded to three digits: page 7
-                ' gives "007". Indexes above 999 keep only their last three digits, so 1234 gives
-                ' "234".
-                Dim filout As FileStream = New FileStream(strOutFile.Replace("%1", Right("000" & CStr(i), 3)), FileMode.Create, FileAccess.Write)
+                ' gives "007", page 1234 gives "1234".
+                Dim filout As FileStream = New FileStream(strOutFile.Replace("%1", Format(i, "000")), FileMode.Create, FileAccess.Write)
                 errStep = 8
                 enc.Save(filout)
                 errStep = 9
@@ -279,7 +279,8 @@ Module cav6_printerhelp_sdk
         ' count is returned.
         System.Windows.Threading.Dispatcher.CurrentDispatcher.Invoke(System.Windows.Threading.DispatcherPriority.SystemIdle, New System.Windows.Threading.DispatcherOperationCallback(Function() Nothing), Nothing)
         LogAction("xpsToBmp> pc " & pageCount)
-        LogAction("xpsToBmp> T: " & DateDiff(DateInterval.Second, Now, ddd))
+        LogAction("xpsToBmp> T: " & DateDiff(DateInterval.Second, ddd, Now))
+        xpsDoc.Close()
         Return pageCount
 
     End Function
@@ -328,7 +329,7 @@ Module cav6_printerhelp_sdk
                 enc = New System.Windows.Media.Imaging.BmpBitmapEncoder
                 enc.Frames.Add(System.Windows.Media.Imaging.BitmapFrame.Create(renderBitmap))
                 errStep = 7
-                Dim filout As FileStream = New FileStream(strOutFile.Replace("%1", Right("000" & CStr(i), 3)), FileMode.Create, FileAccess.Write)
+                Dim filout As FileStream = New FileStream(strOutFile.Replace("%1", Format(i, "000")), FileMode.Create, FileAccess.Write)
                 errStep = 8
                 enc.Save(filout)
                 errStep = 9
@@ -347,7 +348,8 @@ Module cav6_printerhelp_sdk
         Next
         System.Windows.Threading.Dispatcher.CurrentDispatcher.Invoke(System.Windows.Threading.DispatcherPriority.SystemIdle, New System.Windows.Threading.DispatcherOperationCallback(Function() Nothing), Nothing)
         LogAction("xpsToBmp> pc " & pageCount)
-        LogAction("xpsToBmp> T: " & DateDiff(DateInterval.Second, Now, ddd))
+        LogAction("xpsToBmp> T: " & DateDiff(DateInterval.Second, ddd, Now))
+        xpsDoc.Close()
         Return pageCount
 
     End Function
@@ -357,7 +359,7 @@ Module cav6_printerhelp_sdk
     ''' printed together as one batch, and the whole job is repeated once per copy.
     ''' </summary>
     Private Function xpsToPrinter(ByVal xpsFile As String, ByVal strOutFile As String, ByVal strDone As String, ByVal strSessionID As String, Optional ByVal nroCopias As Long = 1) As Long
-        Dim strFileInfo As String = xpsFile.Replace(".xps", ".ini")
+        Dim strFileInfo As String = IO.Path.ChangeExtension(xpsFile, ".ini")
         '<#20140801 declara clase
         Dim xpsUtils As XPSProcessingUtilities = New XPSProcessingUtilities()
 
@@ -429,7 +431,7 @@ Module cav6_printerhelp_sdk
                             ' example, three pages 1, 2 and 3 give intPos 3 and a temp array
                             ' holding indexes 0 to 2.
                             Dim intPagesTemp() As Integer = intPages.Clone
-                            Dim strTemp As String = xpsFile.Replace(".xps", "_" & Right("000" & nroPareja, 3) & ".xps")
+                            Dim strTemp As String = IO.Path.ChangeExtension(xpsFile, Nothing) & "_" & Right("000" & nroPareja, 3) & ".xps"
                             LogAction(" cf1:" & strTemp)
                             linea = 6
                             ReDim Preserve intPagesTemp(intPos - 1)
@@ -467,7 +469,7 @@ Module cav6_printerhelp_sdk
 
                     linea = 10
                     Dim intPagesTemp() As Integer = intPages.Clone
-                    Dim strTemp As String = xpsFile.Replace(".xps", "_" & Right("000" & nroPareja, 3) & ".xps")
+                    Dim strTemp As String = IO.Path.ChangeExtension(xpsFile, Nothing) & "_" & Right("000" & nroPareja, 3) & ".xps"
                     LogAction(" cf2:" & strTemp)
                     linea = 11
                     ReDim Preserve intPagesTemp(intPos - 1)
@@ -539,7 +541,7 @@ Module cav6_printerhelp_sdk
             End If
             errStep = 13
             ' The queue is looked up by name on the local print server.
-            Dim printServer As PrintServer = New PrintServer(PrintSystemDesiredAccess.AdministrateServer)
+            Dim printServer As PrintServer = New PrintServer()
 
             errStep = 14
             Dim mQueue As PrintQueue = New PrintQueue(printServer, strOutFile)
@@ -548,6 +550,7 @@ Module cav6_printerhelp_sdk
             pdS.PrintQueue = mQueue
             errStep = 16
             pdS.PrintDocument(xpsDoc.GetFixedDocumentSequence.DocumentPaginator, "CAprn:" & strSessionID)
+            xpsDoc.Close()
             errStep = 17
         Catch ex As Exception
             LogAction("xpsPrint err: L: " & errStep & " " & ex.Message)

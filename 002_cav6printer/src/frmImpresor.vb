@@ -34,12 +34,13 @@ Public Class frmImpresor
             pd.PrintTicket.OutputColor = System.Printing.OutputColor.Monochrome
         End If
 
-        Dim server As System.Printing.PrintServer = New System.Printing.PrintServer(PrintSystemDesiredAccess.AdministrateServer)
+        Dim server As System.Printing.PrintServer = New System.Printing.PrintServer()
         Dim queue As System.Printing.PrintQueue = New System.Printing.PrintQueue(server, "Samsung ML-1660 Series")
         pd.PrintQueue = queue
         ' The dialog is never shown, so the ticket colour and queue set above are used as they
         ' stand.
         pd.PrintDocument(doc.GetFixedDocumentSequence().DocumentPaginator, "Document title")
+        doc.Close()
 
     End Sub
 
@@ -58,6 +59,6 @@ Public Class frmImpresor
     Private Sub btnProcess_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnProcess.Click
         ' Output names come from the input path. For example, c:\temp\ca\caprn_25.xps gives
         ' caprn_25%1.bmp and caprn_25_done.txt.
-        cav6_printerhelp_sdk.doAction("extract", txtInput.Text, txtInput.Text.Replace(".xps", "%1.bmp"), txtInput.Text.Replace(".xps", "_done.txt"), "", "")
+        cav6_printerhelp_sdk.doAction("extract", txtInput.Text, IO.Path.ChangeExtension(txtInput.Text, Nothing) & "%1.bmp", IO.Path.ChangeExtension(txtInput.Text, Nothing) & "_done.txt", "", "")
     End Sub
 End Class
