@@ -66,7 +66,7 @@ Module cav6_printerhelp_sdk
 
     End Sub
     Sub doAction(ByVal strAction As String, ByVal strInput As String, ByVal strOutput As String, ByVal strDone As String, Optional ByVal _strSessionID As String = "", Optional ByVal _strData As String = "")
-        Dim lowres As Long
+        Dim totalPages As Long
 
         ' Empty optional values leave the module fields as parsed, so the restart and the print
         ' job still see them.
@@ -117,17 +117,17 @@ Module cav6_printerhelp_sdk
 
 
             Case "extract"
-                lowres = -1
+                totalPages = -1
                 ' Empty or non-numeric data gives start page 0.
-                Dim strPages = CLng(Val(strData))
-                Dim res2 = xpsToBmp2(strInput, strOutput, lowres, strPages)
-                LogAction("xps res: " & res2 & ", " & lowres & ", " & strPages)
-                ' Restart rule: lowres now holds the document page count and res2 the index after
-                ' the last page rendered. A new process continues from res2 only when pages remain
-                ' and this run made progress. For example, with start 0 and 40 of 120 pages done,
-                ' it restarts with -data:40. If the file is missing, both values are -1, the test
-                ' fails and -1 is written.
-                If (res2 < lowres And strPages < res2) Then
+                Dim startPage = CLng(Val(strData))
+                Dim pagesDone = xpsToBmp2(strInput, strOutput, totalPages, startPage)
+                LogAction("xps res: " & pagesDone & ", " & totalPages & ", " & startPage)
+                ' Restart rule: totalPages now holds the document page count and pagesDone the index
+                ' after the last page rendered. A new process continues from pagesDone only when
+                ' pages remain and this run made progress. For example, with start 0 and 40 of 120
+                ' pages done, it restarts with -data:40. If the file is missing, both values are -1,
+                ' the test fails and -1 is written.
+                If (pagesDone < totalPages And startPage < pagesDone) Then
                     Dim Info As New ProcessStartInfo()
                     Info.FileName = Environment.GetCommandLineArgs()(0)
                     ' Empty values compare equal to Nothing, so those switches are left out.
@@ -136,7 +136,7 @@ Module cav6_printerhelp_sdk
                         IIf(strOutput <> Nothing, " -output:" & Chr(34) & strOutput & Chr(34), Nothing) &
                         IIf(strDone <> Nothing, " -done:" & Chr(34) & strDone & Chr(34), Nothing) &
                         IIf(strSessionID <> Nothing, " -session:" & Chr(34) & strSessionID & Chr(34), Nothing) &
-                        " -data:" & res2
+                        " -data:" & pagesDone
                     Info.UseShellExecute = False
                     Info.WindowStyle = ProcessWindowStyle.Hidden
                     Dim p As Process = Process.Start(Info)
@@ -148,7 +148,7 @@ Module cav6_printerhelp_sdk
                     If strDone <> "" Then
                         If File.Exists(strDone) Then File.Delete(strDone)
                         Dim oFicheroDone As New StreamWriter(strDone)
-                        oFicheroDone.Write(res2)
+                        oFicheroDone.Write(pagesDone)
                         oFicheroDone.Close()
                         oFicheroDone.Dispose()
                     End If
