@@ -201,7 +201,7 @@ Module cav6_printerhelp_sdk
         Dim pageCount As Long = StartPage
         Dim enc As System.Windows.Media.Imaging.BitmapEncoder
         Dim renderBitmap As System.Windows.Media.Imaging.RenderTargetBitmap
-        Dim ddd As DateTime = Now
+        Dim startTime As DateTime = Now
         Dim height As Long
         Dim height_actual As Long
         Dim width As Long
@@ -222,7 +222,7 @@ Module cav6_printerhelp_sdk
                 If Application.OpenForms.Count > 0 Then
                     ' The window title shows elapsed seconds and the current page only when a form
                     ' is open.
-                    Application.OpenForms(0).Text = DateDiff(DateInterval.Second, ddd, Now) & "Page: " & i
+                    Application.OpenForms(0).Text = DateDiff(DateInterval.Second, startTime, Now) & "Page: " & i
                 End If
                 errStep = 1
                 ' The height keeps the page's aspect ratio at a width of 350. An A4 page of 793.7
@@ -279,7 +279,7 @@ Module cav6_printerhelp_sdk
         ' count is returned.
         System.Windows.Threading.Dispatcher.CurrentDispatcher.Invoke(System.Windows.Threading.DispatcherPriority.SystemIdle, New System.Windows.Threading.DispatcherOperationCallback(Function() Nothing), Nothing)
         LogAction("xpsToBmp> pc " & pageCount)
-        LogAction("xpsToBmp> T: " & DateDiff(DateInterval.Second, ddd, Now))
+        LogAction("xpsToBmp> T: " & DateDiff(DateInterval.Second, startTime, Now))
         xpsDoc.Close()
         Return pageCount
 
@@ -293,7 +293,7 @@ Module cav6_printerhelp_sdk
         Dim pageCount As Long = 0
         Dim enc As System.Windows.Media.Imaging.BitmapEncoder
         Dim renderBitmap As System.Windows.Media.Imaging.RenderTargetBitmap
-        Dim ddd As DateTime = Now
+        Dim startTime As DateTime = Now
         Dim height As Long
         Dim height_actual As Long
         Dim width As Long
@@ -308,7 +308,7 @@ Module cav6_printerhelp_sdk
                 height = 0
                 width = 350
                 If Application.OpenForms.Count > 0 Then
-                    Application.OpenForms(0).Text = DateDiff(DateInterval.Second, ddd, Now) & "Page: " & i
+                    Application.OpenForms(0).Text = DateDiff(DateInterval.Second, startTime, Now) & "Page: " & i
                 End If
                 errStep = 1
                 height = CInt(width * pag.Size.Height / pag.Size.Width)
@@ -348,7 +348,7 @@ Module cav6_printerhelp_sdk
         Next
         System.Windows.Threading.Dispatcher.CurrentDispatcher.Invoke(System.Windows.Threading.DispatcherPriority.SystemIdle, New System.Windows.Threading.DispatcherOperationCallback(Function() Nothing), Nothing)
         LogAction("xpsToBmp> pc " & pageCount)
-        LogAction("xpsToBmp> T: " & DateDiff(DateInterval.Second, ddd, Now))
+        LogAction("xpsToBmp> T: " & DateDiff(DateInterval.Second, startTime, Now))
         xpsDoc.Close()
         Return pageCount
 
