@@ -363,8 +363,8 @@ Module cav6_printerhelp_sdk
         '<#20140801 declara clase
         Dim xpsUtils As XPSProcessingUtilities = New XPSProcessingUtilities()
 
-        Dim strSize As String
-        Dim strPrn As String
+        Dim strColor As String
+        Dim strQuality As String
 
         Dim dataInfo() As String
         Dim strArrayPages() As String
@@ -378,8 +378,8 @@ Module cav6_printerhelp_sdk
         Dim linea As Long
         If nroCopias < 1 Then nroCopias = 1
         For x = 1 To nroCopias
-            strSize = ""
-            strPrn = ""
+            strColor = ""
+            strQuality = ""
             intPos = 0
             Try
                 Dim myReader As StreamReader = New StreamReader(strFileInfo) 'ruta
@@ -408,19 +408,19 @@ Module cav6_printerhelp_sdk
 
                         linea = 3
                         dataInfo = strArrayPages(k).Split("|")
-                        If dataInfo(1) <> strSize Then
+                        If dataInfo(1) <> strColor Then
                             linea = 4
-                            If strSize = "" Then
+                            If strColor = "" Then
                                 linea = 5
-                                strSize = dataInfo(1)
+                                strColor = dataInfo(1)
                             Else
                                 blnSplit = True
                             End If
                         End If
 
-                        If dataInfo(2) <> strPrn Then
-                            If strPrn = "" Then
-                                strPrn = dataInfo(2)
+                        If dataInfo(2) <> strQuality Then
+                            If strQuality = "" Then
+                                strQuality = dataInfo(2)
                             Else
                                 blnSplit = True
                             End If
@@ -444,15 +444,15 @@ Module cav6_printerhelp_sdk
                             LogAction(" xpsPrn:" & strTemp)
                             ' The colour field "COLOR" selects colour printing, and any quality
                             ' other than "NORMAL" selects high quality.
-                            xpsPrint(strTemp, strOutFile, strSessionID, strSize = "COLOR", (strPrn <> "NORMAL"))
+                            xpsPrint(strTemp, strOutFile, strSessionID, strColor = "COLOR", (strQuality <> "NORMAL"))
 
                             nroPareja = nroPareja + 1
                             linea = 8
                             intPos = 0
                             ' The page that changed the settings opens the next batch.
                             intPages(intPos) = k + 1
-                            strSize = dataInfo(1)
-                            strPrn = dataInfo(2)
+                            strColor = dataInfo(1)
+                            strQuality = dataInfo(2)
                         Else
 
                             intPages(intPos) = k + 1 'indice en 0
@@ -479,7 +479,7 @@ Module cav6_printerhelp_sdk
                     xpsUtils.RetainPagesFromXpsFile(strTemp, intPagesTemp)
                     linea = 13
                     LogAction(" xpsPrn2:" & strTemp)
-                    xpsPrint(strTemp, strOutFile, strSessionID, strSize = "COLOR", (strPrn <> "NORMAL"))
+                    xpsPrint(strTemp, strOutFile, strSessionID, strColor = "COLOR", (strQuality <> "NORMAL"))
 
                     linea = 14
 
