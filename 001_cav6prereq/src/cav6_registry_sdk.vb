@@ -47,7 +47,7 @@ Public Module cav6_registry_sdk
         Try
             ' The key is not created here; if it is missing, OpenSubKey returns Nothing and the
             ' call below throws, giving False.
-            Dim objReg As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\ElvaNix Software\" & strKey, True)
+            Dim objReg As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(CARegistryPath & "\" & strKey, True)
             objReg.SetValue(strValueName, strValue)
             objReg.Close()
             CaRegSetValue = True
@@ -60,7 +60,7 @@ Public Module cav6_registry_sdk
     Function CaRegDeleteKey(ByVal strKey As String, ByVal strValueName As String) As Boolean
 
         Try
-            Dim objReg As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\ElvaNix Software\" & strKey, True)
+            Dim objReg As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(CARegistryPath & "\" & strKey, True)
             ' strValueName names a subkey; True makes a missing subkey throw, so the result is
             ' False.
             objReg.DeleteSubKey(strValueName, True)
