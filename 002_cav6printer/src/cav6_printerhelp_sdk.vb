@@ -184,8 +184,6 @@ Module cav6_printerhelp_sdk
         Dim xpsDoc As New System.Windows.Xps.Packaging.XpsDocument(xpsFile, IO.FileAccess.Read)
         Dim seq As System.Windows.Documents.FixedDocumentSequence = xpsDoc.GetFixedDocumentSequence()
 
-        For i As Integer = 0 To seq.DocumentPaginator.PageCount() - 1
-        Next
         testXps = seq.DocumentPaginator.PageCount.ToString
         xpsDoc.Close()
     End Function
@@ -500,14 +498,12 @@ Module cav6_printerhelp_sdk
     End Function
     Private Function xpsPrint(ByVal xpsFile As String, ByVal strOutFile As String, ByVal strSessionID As String, ByVal blnColor As Boolean, ByVal blnCalidadAlta As Boolean) As Boolean
         Dim errStep As Long
-        Dim path As String
-        path = xpsFile
         errStep = 0
         Try
 
             errStep = 1
             Dim xpsDoc As System.Windows.Xps.Packaging.XpsDocument
-            xpsDoc = New System.Windows.Xps.Packaging.XpsDocument(path, IO.FileAccess.Read)
+            xpsDoc = New System.Windows.Xps.Packaging.XpsDocument(xpsFile, IO.FileAccess.Read)
 
             errStep = 2
             Dim pdS As New System.Windows.Controls.PrintDialog()
@@ -565,9 +561,7 @@ Module cav6_printerhelp_sdk
     ''' </summary>
     Function XPSInstallDriver() As String
         SetPrinterParameters()
-        Dim result As String = "OK:EMF"
-        result = "OK:XPS"
-        Return result
+        Return "OK:XPS"
     End Function
     ''' <summary>
     ''' Sets KeepPrintedJobs on printers whose lower-cased name contains the marker below. Put is
