@@ -610,7 +610,7 @@ Module cav6_printerhelp_sdk
 
         Try
             Dim oFichero As New StreamWriter(Application.ExecutablePath.ToLower.Replace("cav6printerhelp.exe", "") & csLogFile, True)
-            oFichero.WriteLine("caph v" & Application.ProductVersion.ToString & "T: " & System.Threading.Thread.CurrentThread.ManagedThreadId & " " & Now & ": " & str)
+            oFichero.WriteLine("caph v" & Application.ProductVersion & "T: " & System.Threading.Thread.CurrentThread.ManagedThreadId & " " & Now & ": " & str)
             oFichero.Close()
             oFichero.Dispose()
         Catch ex As Exception
